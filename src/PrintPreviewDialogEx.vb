@@ -117,24 +117,26 @@ Public Class PrintPreviewDialogEx
 
     ' Returns a reference to the close button
     Private Function GetCloseButton() As Button
-        ' The close button is a private field of PrintPreviewDialog, looked up by name. If no
-        ' such field exists, GetField returns Nothing and the next line throws.
+        ' The close button is a private field of PrintPreviewDialog, looked up by name. Where no
+        ' such field exists (Mono), it is the Button inside the toolbar.
         Dim field As FieldInfo = GetType(PrintPreviewDialog). _
             GetField("closeButton", Reflection.BindingFlags.NonPublic Or _
             Reflection.BindingFlags.Public Or _
             Reflection.BindingFlags.Instance)
+        If field Is Nothing Then Return ParentToolbar.Controls.OfType(Of Button)().First()
         Return CType(field.GetValue(Me), Button)
     End Function
 
     ' Returns a reference to the Toolbar of the base class
     Public ReadOnly Property ParentToolbar() As System.Windows.Forms.ToolBar
         Get
-            ' Same name lookup for the base toolbar. The constructor depends on it, so a
-            ' missing "toolBar1" field makes construction fail.
+            ' Same name lookup for the base toolbar. Where no "toolBar1" field exists (Mono), it
+            ' is the ToolBar among the dialog's controls.
             Dim field As FieldInfo = GetType(PrintPreviewDialog). _
                 GetField("toolBar1", Reflection.BindingFlags.NonPublic Or _
                 Reflection.BindingFlags.Public Or _
                 Reflection.BindingFlags.Instance)
+            If field Is Nothing Then Return Controls.OfType(Of ToolBar)().First()
             Return CType(field.GetValue(Me), ToolBar)
         End Get
     End Property

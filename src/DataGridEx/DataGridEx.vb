@@ -1078,10 +1078,9 @@ Namespace DataGridEx
                   End If
                 End If
 
-                ' curCol counts only the columns drawn here, so GetCellBounds is addressed by
-                ' display position rather than by style index.
+                ' GetCellBounds takes the style index, which hidden and non-text columns hold too.
                 If bIsDataTable OrElse (RedFontFieldName <> "" AndAlso TypeOf cs Is DataGridTextBoxColumn) Then
-                  curCol = curCol + 1
+                  curCol = index
                   Dim dgRect As Rectangle = dg.GetCellBounds(curRow, curCol)
 
                   ' Names are compared case-insensitively with commas wrapped around both sides.

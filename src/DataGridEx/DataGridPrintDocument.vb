@@ -77,10 +77,11 @@ Namespace DataGridEx
         Protected Overrides Sub OnBeginPrint(ByVal ev As PrintEventArgs)
             ' Set the starting value for the current row to print.
             MyBase.OnBeginPrint(ev)
-            ' Resetting here lets the same document be printed again from the first row and
-            ' column.
+            ' Resetting here lets the same document be printed again from the first row, column
+            ' and page number.
             CurRow = 0
             CurCol = 0
+            CurrentPageNumber = 0
             NextFirstCol = 0
             npp = 0
             ' Get the default font for the dataGrid control.
@@ -248,9 +249,9 @@ Namespace DataGridEx
             ' gives Fix(99/43) + 1 = 3. An empty view still gives 1.
             ev.Graphics.DrawString("第 " & (CurrentPageNumber + 1).ToString() & " 页/共 " & (Fix((objView.Count - 1) / MaxRowCount) + 1).ToString() & " 页", textFont, Brushes.Black, bounds, strFormat)
 
-            ' npp counts pages since the last question. If privNP is zero or less, the question
-            ' comes on every page.
-            If npp >= privNP Then
+            ' npp counts pages since the last question. If privNP is zero or less (Print passes
+            ' -1), no question is asked.
+            If privNP > 0 AndAlso npp >= privNP Then
                 If MessageBox.Show(privStrQuestion, "打印", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.No Then
                     ev.HasMorePages = False
                     Exit Sub
