@@ -156,9 +156,9 @@ Public Class DataGridExTests
             Grid.RedFontRowCondition = "Amount > 400"
             Grid.RedFontFieldNames = "customer,AMOUNT"
             Dim Image As Bitmap = Render(Grid)
-            For Row As Integer = 0 To 5
-                Dim Reds = Enumerable.Range(0, 4).Select(Function(c) Pixels(Image, Grid.GetCellBounds(Row, c), Red) > 0)
-                Assert.Equal({False, Row >= 4, False, Row >= 4}, Reds)
+            For Each Row As Integer In Enumerable.Range(0, 6)
+                Dim r As Integer = Row
+                Assert.Equal({False, r >= 4, False, r >= 4}, Enumerable.Range(0, 4).Select(Function(c) Pixels(Image, Grid.GetCellBounds(r, c), Red) > 0))
             Next
             Dim Number As New Rectangle(0, Grid.GetCellBounds(2, 0).Top, Grid.GetCellBounds(2, 0).Left, Grid.GetCellBounds(2, 0).Height)
             Assert.True(Pixels(Image, Number, Ink) > 0)
