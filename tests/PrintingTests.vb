@@ -46,19 +46,20 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
-    Public Sub AWideTableGoesOnInAColumnBandOnlyWhenTheUserSaysYes()
+    Public Sub AWideTableGoesOnInAColumnBandOnlyWhenTheUserSaysYesAndStartsAgainAtColumnOne()
         Using Form As New GridForm(3)
             Dim Column As RecordingColumn = Recorded(Form, 300)
             For Each Style As DataGridColumnStyle In Form.Grid.TableStyles(0).GridColumnStyles
                 Style.Width = 300
             Next
             Dim Document As New DataGridPrintDocument(Form.Grid, Nothing, Form.Table, Form.Manager, 100, "")
-            Answer(AddressOf Cancel)
-            Assert.Equal(1, Pages(Document))
-            Assert.Empty(Column.Rows)
             Answer(AddressOf Accept)
             Assert.Equal(2, Pages(Document))
             Assert.Equal({0, 1, 2}, Column.Rows)
+            Column.Rows.Clear()
+            Answer(AddressOf Cancel)
+            Assert.Equal(1, Pages(Document))
+            Assert.Empty(Column.Rows)
         End Using
     End Sub
 
