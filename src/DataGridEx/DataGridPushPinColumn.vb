@@ -41,14 +41,15 @@ Public Class DataGridPushPinColumn
         ' The grid asks again for the cell being edited (on click, on focus), so the editor of
         ' that row is kept; the old one goes only after the new one stands, since disposing it
         ' can commit it and call Edit again.
+        Dim Value As Boolean = GetValue(source, rowNum)
         If Editor Is Nothing OrElse EditRow <> rowNum Then
             Dim Old As PushPinControl = Editor
-            Editor = New PushPinControl(GetValue(source, rowNum), Me, source, rowNum)
+            Editor = New PushPinControl(Value, Me, source, rowNum)
             EditRow = rowNum
             DataGridTableStyle.DataGrid.Controls.Add(Editor)
             If Not Old Is Nothing Then Old.Dispose()
         End If
-        Editor.Value = GetValue(source, rowNum)
+        Editor.Value = Value
         Editor.Bounds = bounds
         Editor.Visible = cellIsVisible
         Editor.Focus()
