@@ -96,16 +96,17 @@ Public Class PrintingTests
             Assert.True(Shown.TableDocument.DefaultPageSettings.Landscape)
 
             Dim Folder As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
-            Dim Before As Integer = If(IO.Directory.Exists(Folder), IO.Directory.GetFiles(Folder).Length, 0)
+            Dim Printed = Function() If(IO.Directory.Exists(Folder), IO.Directory.GetFiles(Folder).Length, 0)
+            Dim Before As Integer = Printed()
             Answer(AddressOf Cancel)
             Grid.Print(Nothing, Form.Table, Form.Manager)
             Answer(AddressOf Accept)
             Grid.Print(Nothing, Form.Table, Form.Manager)
             Dim Until As Date = Now.AddSeconds(20)
-            Do While Now < Until AndAlso If(IO.Directory.Exists(Folder), IO.Directory.GetFiles(Folder).Length, 0) = Before
+            Do While Now < Until AndAlso Printed() = Before
                 Pump(200)
             Loop
-            Assert.Equal(Before + 1, IO.Directory.GetFiles(Folder).Length)
+            Assert.Equal(Before + 1, Printed())
         End Using
     End Sub
 
