@@ -27,8 +27,8 @@ Friend Module Helpers
         Loop While Now < Until
     End Sub
 
-    ' Calls Reply with the next modal dialog as soon as it is shown.
-    Friend Sub Answer(ByVal Reply As Action(Of Form))
+    ' Calls Reply with the next modal dialog as soon as it is shown, unless its timer is disposed.
+    Friend Function Answer(ByVal Reply As Action(Of Form)) As Timer
         Dim t As New Timer
         t.Interval = 50
         AddHandler t.Tick, Sub()
@@ -38,7 +38,8 @@ Friend Module Helpers
                                Reply(f)
                            End Sub
         t.Start()
-    End Sub
+        Return t
+    End Function
 
     Friend Sub Accept(ByVal f As Form)
         CType(f.AcceptButton, Button).PerformClick()

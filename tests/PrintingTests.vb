@@ -78,6 +78,26 @@ Public Class PrintingTests
     End Sub
 
     <Fact>
+    Public Sub APrintBegunWhileTheSameDocumentAsksIsCancelledAndTheRunningOneFinishes()
+        Using Form As New GridForm(60)
+            Dim Document As New DataGridPrintDocument(Form.Grid, Nothing, Form.Table, Form.Manager, 1, "继续?")
+            Dim Printed, Inner As Integer
+            AddHandler Document.PrintPage, Sub(s, e) Printed += 1
+            Answer(Sub(f)
+                       ' Mono's preview control prints its document again when it repaints.
+                       Using Answer(AddressOf Cancel)
+                           Document.Print()
+                           Inner = Printed - 1
+                       End Using
+                       Answer(AddressOf Accept)
+                       Accept(f)
+                   End Sub)
+            Assert.Equal(2, Pages(Document))
+            Assert.Equal(0, Inner)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PageSetupIsKeptForPrintAndPreview()
         Using Form As New GridForm
             Dim Grid As DataGridEx.DataGridEx = Form.Grid

@@ -77,6 +77,12 @@ Namespace DataGridEx
         Protected Overrides Sub OnBeginPrint(ByVal ev As PrintEventArgs)
             ' Set the starting value for the current row to print.
             MyBase.OnBeginPrint(ev)
+            ' Mono's preview starts this document again when it repaints during a question: cancel that.
+            If Not RunningPrint Is Nothing Then
+                ev.Cancel = True
+                Return
+            End If
+            RunningPrint = ev
             ' Resetting here lets the same document be printed again from the first row, column
             ' and page number.
             CurRow = 0
@@ -90,6 +96,13 @@ Namespace DataGridEx
         End Sub
 
         Private CurRow, CurCol, NextFirstCol, npp As Integer
+        Private RunningPrint As PrintEventArgs
+
+        Protected Overrides Sub OnEndPrint(ByVal ev As PrintEventArgs)
+            MyBase.OnEndPrint(ev)
+            ' Only the print that started the run ends it; Mono calls this for no cancelled one.
+            If ev Is RunningPrint Then RunningPrint = Nothing
+        End Sub
 
         Protected Overrides Sub OnPrintPage(ByVal ev As PrintPageEventArgs)
             MyBase.OnPrintPage(ev)
