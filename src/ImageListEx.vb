@@ -64,12 +64,12 @@ Public Class ImageListEx
     End Function
 
     Public Function Add(ByVal ImageObject As IO.Stream) As String
+        ImgList.Images.Add(Image.FromStream(ImageObject))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ' Generated names count from 1 while indexes count from 0, so the third image, at index 2,
         ' is "NoNameImage3".
         ImgName(ImgCount - 1) = "NoNameImage" + ImgCount.ToString
-        ImgList.Images.Add(Image.FromStream(ImageObject))
         Return ImgName(ImgCount - 1)
     End Function
 
@@ -77,10 +77,10 @@ Public Class ImageListEx
     ''' Named overloads return the new index. Unnamed ones return the generated name.
     ''' </summary>
     Public Function Add(ByVal ImageObject As IO.Stream, ByVal ImageName As String) As Integer
+        ImgList.Images.Add(Image.FromStream(ImageObject))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ImgName(ImgCount - 1) = ImageName
-        ImgList.Images.Add(Image.FromStream(ImageObject))
         Return ImgCount - 1
     End Function
 
@@ -101,34 +101,34 @@ Public Class ImageListEx
     End Function
 
     Public Function Add(ByVal ImageFile As String) As String
+        ImgList.Images.Add(Image.FromFile(ImageFile))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ImgName(ImgCount - 1) = "NoNameImage" + ImgCount.ToString
-        ImgList.Images.Add(Image.FromFile(ImageFile))
         Return ImgName(ImgCount - 1)
     End Function
 
     Public Function Add(ByVal ImageFile As String, ByVal ImageName As String) As Integer
+        ImgList.Images.Add(Image.FromFile(ImageFile))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ImgName(ImgCount - 1) = ImageName
-        ImgList.Images.Add(Image.FromFile(ImageFile))
         Return ImgCount - 1
     End Function
 
     Public Function Add(ByVal ImageByte() As Byte) As String
+        ImgList.Images.Add(Image.FromStream(New IO.MemoryStream(ImageByte)))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ImgName(ImgCount - 1) = "NoNameImage" + ImgCount.ToString
-        ImgList.Images.Add(Image.FromStream(New IO.MemoryStream(ImageByte)))
         Return ImgName(ImgCount - 1)
     End Function
 
     Public Function Add(ByVal ImageByte() As Byte, ByVal ImageName As String) As Integer
+        ImgList.Images.Add(Image.FromStream(New IO.MemoryStream(ImageByte)))
         ImgCount += 1
         ReDim Preserve ImgName(ImgCount - 1)
         ImgName(ImgCount - 1) = ImageName
-        ImgList.Images.Add(Image.FromStream(New IO.MemoryStream(ImageByte)))
         Return ImgCount - 1
     End Function
 End Class

@@ -33,6 +33,9 @@ Public Class ImageListExTests
         Assert.Equal(5, List.Add(File, "file"))
         Assert.Equal("NoNameImage7", List.Add(Png()))
         Assert.Equal(7, List.Add(Png(), "bytes"))
+        ' An image that can't be read adds nothing, so names and indexes stay in step.
+        Assert.ThrowsAny(Of Exception)(Function() List.Add(New Byte() {1, 2, 3}))
+        Assert.ThrowsAny(Of Exception)(Function() List.Add(File & ".missing", "missing"))
 
         Assert.Equal(8, List.Count)
         Assert.Equal(8, List.ImageList.Images.Count)

@@ -33,11 +33,17 @@ Public Class PrintingTests
             Dim Column As RecordingColumn = Recorded(Form, 100)
             Dim Document As New DataGridPrintDocument(Form.Grid, Nothing, Form.Table, Form.Manager, 100, "")
             Dim Starts As New List(Of Integer)
-            AddHandler Document.PrintPage, Sub(s, e) Starts.Add(Column.Rows.Count)
+            Dim Bottom As Integer
+            AddHandler Document.PrintPage, Sub(s, e)
+                                               Starts.Add(Column.Rows.Count)
+                                               Bottom = e.PageBounds.Bottom - e.MarginBounds.Bottom
+                                           End Sub
             Dim Count As Integer = Pages(Document)
             Assert.Equal(Enumerable.Range(0, 120), Column.Rows)
             Assert.True(Count > 1)
             Assert.Equal(CInt(Math.Ceiling(120 / Starts(1))), Count)
+            ' The printer's A4 pages keep room below the rows for the footer.
+            Assert.Equal(130, Bottom)
 
             Column.Rows.Clear()
             Assert.Equal(Count, Pages(Document))

@@ -571,6 +571,7 @@ Namespace DataGridEx
         ' Maximize it on the screen and give the user the chance to print form there.
         PPD.WindowState = FormWindowState.Maximized
         PPD.ShowDialog()
+        PPD.Dispose()
 
       Catch ex As Exception
 
@@ -630,10 +631,6 @@ Namespace DataGridEx
       ' Nothing is drawn when the clip area starts below the header.
       If ClipRect.Top < HeaderHeight Then
 
-        Dim HeaderB As New SolidBrush(HeaderBackColor)
-        Dim HeaderF As New SolidBrush(HeaderForeColor)
-        Dim BckgrB As New SolidBrush(BackgroundColor)
-
         Dim dt As DataTable
         If TypeOf DataSource Is DataTable Then
           dt = CType(Me.DataSource, DataTable)
@@ -658,6 +655,10 @@ Namespace DataGridEx
           ' With an empty table only the native paint remains.
           If dt.Rows.Count = 0 Then Exit Sub
         End If
+
+        Dim HeaderB As New SolidBrush(HeaderBackColor)
+        Dim HeaderF As New SolidBrush(HeaderForeColor)
+        Dim BckgrB As New SolidBrush(BackgroundColor)
 
         Dim i As Integer
         Dim CWidth As Integer
@@ -710,6 +711,7 @@ Namespace DataGridEx
         myPen.Dispose()
         HeaderB.Dispose()
         HeaderF.Dispose()
+        BckgrB.Dispose()
 
 
       End If
@@ -1025,7 +1027,7 @@ Namespace DataGridEx
           ' Row numbers are 1-based, drawn at x = 15 near each row's top.
           If _ShowRowNumber Then
             g.DrawString(IIf(_ShowRowNumber, CStr(curRow + 1), "").ToString, _
-                               dg.Font, New SolidBrush(Color.Black), 15, dg.GetCellBounds(curRow, 0).Top + 2)
+                               dg.Font, Brushes.Black, 15, dg.GetCellBounds(curRow, 0).Top + 2)
           End If
 
 

@@ -104,6 +104,16 @@ Namespace DataGridEx
             If ev Is RunningPrint Then RunningPrint = Nothing
         End Sub
 
+        Protected Overrides Sub OnQueryPageSettings(ByVal ev As QueryPageSettingsEventArgs)
+            MyBase.OnQueryPageSettings(ev)
+            ' The footer is drawn one row below MarginBounds, inside the bottom margin, so A4
+            ' pages get a larger bottom margin to leave room for it. Margins are in hundredths of
+            ' an inch, and are set here, before the page's MarginBounds are fixed.
+            If ev.PageSettings.PaperSize.PaperName = "A4" Then
+                ev.PageSettings.Margins.Bottom = 130
+            End If
+        End Sub
+
         Protected Overrides Sub OnPrintPage(ByVal ev As PrintPageEventArgs)
             MyBase.OnPrintPage(ev)
             ' Zero means every remaining column fit on this page.
@@ -111,13 +121,6 @@ Namespace DataGridEx
 
             ' Print each page.
             npp = npp + 1
-
-            ' The footer is drawn one row below MarginBounds, inside the bottom margin, so A4
-            ' pages get a larger bottom margin to leave room for it. Margins are in hundredths of
-            ' an inch.
-            If ev.PageSettings.PaperSize.PaperName = "A4" Then
-                ev.PageSettings.Margins.Bottom = 130
-            End If
 
             Dim i, j, HdHeight, MaxRowCount As Integer
             Dim x, yOffset, measure As Single
@@ -255,12 +258,34 @@ Namespace DataGridEx
             ' objView.Count. Either way it is the next row to print.
             CurRow = i
 
+            ' Column bands split with the same test as the header loop, each one starting over.
+            Dim Bands As Integer = 1
+            Dim BandStart As Integer = 0
+            xBound = x
+            For j = 0 To tbs.GridColumnStyles.Count - 1
+                If xBound + tbs.GridColumnStyles(j).Width >= ev.MarginBounds.Right And j <> BandStart Then
+                    Bands = Bands + 1
+                    BandStart = j
+                    xBound = x
+                End If
+                xBound = xBound + tbs.GridColumnStyles(j).Width
+            Next
+
             bounds = New RectangleF(ev.MarginBounds.Left, ev.MarginBounds.Top + ev.MarginBounds.Height + CurrentRowHeight, ev.MarginBounds.Width, CurrentRowHeight)
+            textFont.Dispose()
             textFont = New Font("宋体", 10)
             strFormat.Alignment = StringAlignment.Far
-            ' The total is the ceiling of rows per page. For example, 100 rows at 43 per page
-            ' gives Fix(99/43) + 1 = 3. An empty view still gives 1.
-            ev.Graphics.DrawString("第 " & (CurrentPageNumber + 1).ToString() & " 页/共 " & (Fix((objView.Count - 1) / MaxRowCount) + 1).ToString() & " 页", textFont, Brushes.Black, bounds, strFormat)
+            ' The total is the ceiling of rows per page, times the column bands. For example, 100
+            ' rows at 43 per page give Fix(99/43) + 1 = 3 pages a band. An empty view still gives 1.
+            ev.Graphics.DrawString("第 " & (CurrentPageNumber + 1).ToString() & " 页/共 " & ((Fix((objView.Count - 1) / MaxRowCount) + 1) * Bands).ToString() & " 页", textFont, Brushes.Black, bounds, strFormat)
+
+            ' Clean up the instruments.
+            PrintPen.Dispose()
+            HeaderPen.Dispose()
+            HeaderBrush.Dispose()
+            PrintBrush.Dispose()
+            textFont.Dispose()
+            strFormat.Dispose()
 
             ' npp counts pages since the last question. If privNP is zero or less (Print passes
             ' -1), no question is asked.
@@ -294,11 +319,6 @@ Namespace DataGridEx
                 CurrentPageNumber = CurrentPageNumber + 1
             End If
 
-            ' Clean up the instruments.
-            PrintPen.Dispose()
-            HeaderPen.Dispose()
-            HeaderBrush.Dispose()
-            PrintBrush.Dispose()
             Return
         End Sub
 

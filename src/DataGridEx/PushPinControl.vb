@@ -66,6 +66,7 @@ Public Class PushPinControl
         ' The image is centred horizontally and top-aligned. For example, width 40 and image 16
         ' give x = 12.
         g.DrawImage(img, (Me.Bounds.Width - img.Width) \ 2, 0, img.Width, img.Height)
+        b.Dispose()
 
     End Sub
 
@@ -80,18 +81,19 @@ Public Class PushPinControl
 
     Private Sub PushPinControl_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Click
         Me.Value = Not Me.Value
-        If Not Me.Value Then
-            Me.objToolTip.SetToolTip(Me, "Disabled")
-        Else
-            Me.objToolTip.SetToolTip(Me, "Enabled")
-        End If
-        ' An exception from SetValue does not stop the toggle or the repaint.
+        ' An exception from SetValue undoes the toggle, so the pin keeps showing the row's value.
         Try
             If Not DGCol Is Nothing Then
                 DGCol.SetValue(DataSource, RowNum, Me.Value)
             End If
         Catch
+            Me.Value = Not Me.Value
         End Try
+        If Not Me.Value Then
+            Me.objToolTip.SetToolTip(Me, "Disabled")
+        Else
+            Me.objToolTip.SetToolTip(Me, "Enabled")
+        End If
         Me.Invalidate()
     End Sub
 
