@@ -1122,6 +1122,8 @@ Namespace DataGridEx
           If nPaintedRows > 50 Then Exit For
 
         Next
+        sb.Dispose()
+        clsFormat.Dispose()
       End If
 
     Catch ex As Exception
