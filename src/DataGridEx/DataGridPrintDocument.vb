@@ -128,9 +128,9 @@ Namespace DataGridEx
 
             Dim PrintPen, HeaderPen As Pen
             Dim HeaderBrush, PrintBrush As SolidBrush
-            Dim rect, ColHeadingRect, CurrencyRect As Rectangle
+            Dim rect, ColHeadingRect, CellRect As Rectangle
             Dim ColHeadingTextRect As RectangleF
-            Dim CurralyTextRect As RectangleF
+            Dim CellTextRect As RectangleF
             Dim bounds As RectangleF
             Dim strFormat As StringFormat
             Dim tbs As DataGridTableStyle
@@ -218,20 +218,20 @@ Namespace DataGridEx
                         Exit For
                     End If
                     If tbs.GridColumnStyles(j).Width Then
-                        CurrencyRect = New Rectangle(xBound, y, tbs.GridColumnStyles(j).Width, CurrentRowHeight)
-                        CurralyTextRect = New RectangleF(xBound, y + 1, CurrencyRect.Width, CurrencyRect.Height)
+                        CellRect = New Rectangle(xBound, y, tbs.GridColumnStyles(j).Width, CurrentRowHeight)
+                        CellTextRect = New RectangleF(xBound, y + 1, CellRect.Width, CellRect.Height)
                         If TypeOf tbs.GridColumnStyles(j) Is IDataGridColumnConstraintEx Then
-                            Dim CostumDGLBOX As IDataGridColumnConstraintEx = CType(tbs.GridColumnStyles(j), IDataGridColumnConstraintEx)
+                            Dim ConstraintColumn As IDataGridColumnConstraintEx = CType(tbs.GridColumnStyles(j), IDataGridColumnConstraintEx)
                             ' Here the row is addressed through privCM by index i, while the other
                             ' branch uses objView(i). Both must list rows in the same order.
-                            CostumDGLBOX.CellPaint(ev.Graphics, CurrencyRect, privCM, i, Brushes.White, Brushes.Black, False)
-                            ev.Graphics.DrawRectangle(PrintPen, CurrencyRect)
+                            ConstraintColumn.CellPaint(ev.Graphics, CellRect, privCM, i, Brushes.White, Brushes.Black, False)
+                            ev.Graphics.DrawRectangle(PrintPen, CellRect)
                         Else
                             ' The border is drawn before the text so the text stays on top. In the
                             ' custom branch it is drawn after, so the cell painting does not cover
                             ' it.
-                            ev.Graphics.DrawRectangle(PrintPen, CurrencyRect)
-                            ev.Graphics.DrawString(objView(i)(tbs.GridColumnStyles(j).MappingName).ToString(), printFont, Brushes.Black, CurralyTextRect)
+                            ev.Graphics.DrawRectangle(PrintPen, CellRect)
+                            ev.Graphics.DrawString(objView(i)(tbs.GridColumnStyles(j).MappingName).ToString(), printFont, Brushes.Black, CellTextRect)
                         End If
                         xBound = xBound + tbs.GridColumnStyles(j).Width
                     End If
