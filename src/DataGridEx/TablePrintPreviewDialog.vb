@@ -37,12 +37,8 @@ Public Class TablePrintPreviewDialog
 
     Private Sub TablePrintPreviewDialog_AddedButtonsClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles MyBase.AddedButtonsClick
         Dim DataSet As DataSet
-        Dim tdoc As DataGridPrintDocument
         ' Both actions receive the whole DataSet holding the printed table, not only that table.
-        tdoc = CType(Me.TableDocument, DataGridPrintDocument)
-        Dim dt As DataTable
-        dt = CType(tdoc.DataTable, DataTable)
-        DataSet = CType(dt.DataSet, DataSet)
+        DataSet = Me.TableDocument.DataTable.DataSet
         ' Tags other than 100 and 101 do nothing.
         Select Case CType(e.Button.Tag, Integer)
 
