@@ -335,13 +335,13 @@ Namespace DataGridEx
         'get current tablestyle, based on DataGridTable name- create one if neccy
         Dim ColNum As Integer = ColumnNumber
         Dim ts As DataGridTableStyle
-        Dim table2 As DataTable
+        Dim dt As DataTable
         If Table IsNot Nothing Then
-          table2 = Table
+          dt = Table
         ElseIf TypeOf DataSource Is DataTable Then
-          table2 = CType(DataSource, DataTable)
+          dt = CType(DataSource, DataTable)
         ElseIf TypeOf DataSource Is DataView Then
-          table2 = CType(DataSource, DataView).Table
+          dt = CType(DataSource, DataView).Table
         Else
           'if a DataTable and DataView aren't bound then skip the event
           Exit Sub
@@ -349,36 +349,36 @@ Namespace DataGridEx
 
         'find the table style
         For Each ts In TableStyles
-          If ts.MappingName = table2.TableName Then
+          If ts.MappingName = dt.TableName Then
             Exit For
           End If
         Next ts
 
         ' The For Each variable keeps the last style when no mapping name matches, so clear it
         ' here.
-        If ts IsNot Nothing AndAlso ts.MappingName <> table2.TableName Then
+        If ts IsNot Nothing AndAlso ts.MappingName <> dt.TableName Then
           ts = Nothing
         End If
 
         'if we didn't find one then create one
         If ts Is Nothing Then
-          ts = CreateTableStyle(table2)
+          ts = CreateTableStyle(dt)
         End If
 
         'the ts is now the tablestyle for current cell we're on
         'make sure there's a width for this column style (if width = 0, don't change it, if it's < 0 then whoa!)
-        If ts.GridColumnStyles(table2.Columns(ColNum).ColumnName).Width <= 0 Then Exit Sub
+        If ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width <= 0 Then Exit Sub
 
         'looks good, not calculate the column width
         Dim width As Integer = 0, Row As Integer
         Dim Fnt As Font = Me.Font
         Dim Graph As Graphics = CreateGraphics()
-        Dim bIsDateTime As Boolean = (table2.Columns(ColNum).DataType Is GetType(DateTime))
+        Dim bIsDateTime As Boolean = (dt.Columns(ColNum).DataType Is GetType(DateTime))
 
-        If table2.Rows.Count > 0 Then
+        If dt.Rows.Count > 0 Then
           Dim MaxWidthRow As Integer = 0, s As String
-          For Row = 0 To table2.Rows.Count - 1
-            s = table2.Rows(Row).Item(ColNum).ToString()
+          For Row = 0 To dt.Rows.Count - 1
+            s = dt.Rows(Row).Item(ColNum).ToString()
             ' The midnight time suffix is dropped only when choosing the longest row.
             If bIsDateTime And Len(s) > 8 Then
               ' Lo mas probable es que las fechas ocupen menos si las visualizamos sin los 8 últimos caracteres " 0:00:00"
@@ -391,11 +391,11 @@ Namespace DataGridEx
             End If
           Next
           ' Only the longest string by character count is measured in pixels.
-          width = CInt(Graph.MeasureString(table2.Rows(MaxWidthRow).Item(ColNum).ToString(), Fnt).Width)
+          width = CInt(Graph.MeasureString(dt.Rows(MaxWidthRow).Item(ColNum).ToString(), Fnt).Width)
           ' Never shrinks a column below its current width.
-          width = Math.Max(width, ts.GridColumnStyles(table2.Columns(ColNum).ColumnName).Width)
+          width = Math.Max(width, ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width)
           width += 15   ' Ajuste por seguridad
-          ts.GridColumnStyles(table2.Columns(ColNum).ColumnName).Width = width
+          ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width = width
         End If
 
         'destroy the graphics thing
@@ -446,7 +446,7 @@ Namespace DataGridEx
     ''' Polls the mouse each second. The event fires only when the cell changes, and leaving the
     ''' cells reports -1, -1 once.
     ''' </summary>
-    Private Sub objTimer_Elapsed(ByVal sender As Object, ByVal e As EventArgs) Handles objTimer.Tick
+    Private Sub objTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles objTimer.Tick
       Dim ht As DataGrid.HitTestInfo = Me.HitTest(Me.PointToClient(Control.MousePosition))
       Dim rowp, colp As Integer
       If ht.Row >= 0 And ht.Column >= 0 And ht.Type = DataGrid.HitTestType.Cell Then
@@ -960,7 +960,7 @@ Namespace DataGridEx
         Dim index As Integer
         Dim nPaintedRows As Integer = 0
         Dim bColorMatch As Boolean
-        Dim bIsDataTable As Boolean
+        Dim bNoTableStyle As Boolean
 
         Dim drFiltered() As DataRow
         Dim dv As DataView
@@ -980,12 +980,11 @@ Namespace DataGridEx
         ' measured.
         Dim BaseRowHeaderWidth As Integer = CInt(g.MeasureString(nRows.ToString, dg.Font).Width) + 15
 
-        ' True when no table style exists, whatever the DataSource type.
-        bIsDataTable = dg.TableStyles.Count = 0
+        bNoTableStyle = dg.TableStyles.Count = 0
 
         ' Without a style the width is always set. With one, it is only ever widened, never
         ' narrowed.
-        If bIsDataTable Then
+        If bNoTableStyle Then
           dg.RowHeaderWidth = BaseRowHeaderWidth
         ElseIf BaseRowHeaderWidth > dg.TableStyles(0).RowHeaderWidth Then
           dg.RowHeaderWidth = BaseRowHeaderWidth
@@ -1045,7 +1044,7 @@ Namespace DataGridEx
 
               curCol = -1
 
-              If bIsDataTable Then
+              If bNoTableStyle Then
                 ' Loop trough all the columns
                 nCols = dv.Table.Columns.Count - 1
               Else
@@ -1057,7 +1056,7 @@ Namespace DataGridEx
                 Dim RedFontFieldName As String
                 Dim cs As DataGridColumnStyle
 
-                If bIsDataTable Then
+                If bNoTableStyle Then
                   CellValue = dg(curRow, index).ToString
                   RedFontFieldName = dv.Table.Columns(index).ColumnName
                 Else
@@ -1081,7 +1080,7 @@ Namespace DataGridEx
                 End If
 
                 ' GetCellBounds takes the style index, which hidden and non-text columns hold too.
-                If bIsDataTable OrElse (RedFontFieldName <> "" AndAlso TypeOf cs Is DataGridTextBoxColumn) Then
+                If bNoTableStyle OrElse (RedFontFieldName <> "" AndAlso TypeOf cs Is DataGridTextBoxColumn) Then
                   curCol = index
                   Dim dgRect As Rectangle = dg.GetCellBounds(curRow, curCol)
 
@@ -1092,7 +1091,7 @@ Namespace DataGridEx
 
                     ' Only cells whose left edge lies right of the row header are repainted, so
                     ' red text never covers the row numbers.
-                    If (bIsDataTable AndAlso dg.RowHeaderWidth < dgRect.Left) OrElse (Not bIsDataTable AndAlso dg.TableStyles(0).RowHeaderWidth < dgRect.Left) Then
+                    If (bNoTableStyle AndAlso dg.RowHeaderWidth < dgRect.Left) OrElse (Not bNoTableStyle AndAlso dg.TableStyles(0).RowHeaderWidth < dgRect.Left) Then
 
                       ' Fill with the back colour first to erase the text the grid already drew,
                       ' then reuse the same brush in red for the value.
