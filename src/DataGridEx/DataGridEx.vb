@@ -311,9 +311,6 @@ Namespace DataGridEx
       Dim gs As DataGridColumnStyle
       Dim g As Graphics = Me.CreateGraphics()
       Dim F As Font = protColumnHeaderFont
-      If Me.CustomColumnHeaders Then
-        F = protColumnHeaderFont
-      End If
 
       For Each gs In ts.GridColumnStyles
         ' Columns with zero width are hidden and stay hidden.
@@ -333,7 +330,6 @@ Namespace DataGridEx
     Private Sub AdjustColumnToOptimumSize(ByVal Table As DataTable, ByVal ColumnNumber As Integer)
       Try
         'get current tablestyle, based on DataGridTable name- create one if neccy
-        Dim ColNum As Integer = ColumnNumber
         Dim ts As DataGridTableStyle
         Dim dt As DataTable
         If Table IsNot Nothing Then
@@ -367,18 +363,18 @@ Namespace DataGridEx
 
         'the ts is now the tablestyle for current cell we're on
         'make sure there's a width for this column style (if width = 0, don't change it, if it's < 0 then whoa!)
-        If ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width <= 0 Then Exit Sub
+        If ts.GridColumnStyles(dt.Columns(ColumnNumber).ColumnName).Width <= 0 Then Exit Sub
 
         'looks good, not calculate the column width
         Dim width As Integer = 0, Row As Integer
         Dim Fnt As Font = Me.Font
         Dim Graph As Graphics = CreateGraphics()
-        Dim bIsDateTime As Boolean = (dt.Columns(ColNum).DataType Is GetType(DateTime))
+        Dim bIsDateTime As Boolean = (dt.Columns(ColumnNumber).DataType Is GetType(DateTime))
 
         If dt.Rows.Count > 0 Then
           Dim MaxWidthRow As Integer = 0, s As String
           For Row = 0 To dt.Rows.Count - 1
-            s = dt.Rows(Row).Item(ColNum).ToString()
+            s = dt.Rows(Row).Item(ColumnNumber).ToString()
             ' The midnight time suffix is dropped only when choosing the longest row.
             If bIsDateTime And Len(s) > 8 Then
               ' Lo mas probable es que las fechas ocupen menos si las visualizamos sin los 8 últimos caracteres " 0:00:00"
@@ -391,11 +387,11 @@ Namespace DataGridEx
             End If
           Next
           ' Only the longest string by character count is measured in pixels.
-          width = CInt(Graph.MeasureString(dt.Rows(MaxWidthRow).Item(ColNum).ToString(), Fnt).Width)
+          width = CInt(Graph.MeasureString(dt.Rows(MaxWidthRow).Item(ColumnNumber).ToString(), Fnt).Width)
           ' Never shrinks a column below its current width.
-          width = Math.Max(width, ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width)
+          width = Math.Max(width, ts.GridColumnStyles(dt.Columns(ColumnNumber).ColumnName).Width)
           width += 15   ' Ajuste por seguridad
-          ts.GridColumnStyles(dt.Columns(ColNum).ColumnName).Width = width
+          ts.GridColumnStyles(dt.Columns(ColumnNumber).ColumnName).Width = width
         End If
 
         'destroy the graphics thing
@@ -736,9 +732,7 @@ Namespace DataGridEx
 
 
       Dim Rows(protNRowsInCaption - 1) As String
-      Dim tmp As String = Sentence
-
-      Dim columns() As String = tmp.Split(" "c)
+      Dim columns() As String = Sentence.Split(" "c)
 
       RowCount = 0
       col = ""
@@ -841,10 +835,7 @@ Namespace DataGridEx
     Public Function GetHeaderWidth(ByVal g As Graphics, ByVal Text As String) As Integer
 
 
-      Dim tmp As String = Text
-      Dim c(0) As Char
-      c(0) = Chr(32)
-      Dim columns() As String = tmp.Split(c)
+      Dim columns() As String = Text.Split(" "c)
       Dim lengths(columns.Length - 1) As Integer
       Dim i As Integer
       Dim MaxWidth As Integer
