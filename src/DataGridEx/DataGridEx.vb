@@ -1016,7 +1016,7 @@ Namespace DataGridEx
         For curRow = FirstRow To nRows - 1
           ' Row numbers are 1-based, drawn at x = 15 near each row's top.
           If _ShowRowNumber Then
-            g.DrawString(IIf(_ShowRowNumber, CStr(curRow + 1), "").ToString, _
+            g.DrawString(CStr(curRow + 1), _
                                dg.Font, Brushes.Black, 15, dg.GetCellBounds(curRow, 0).Top + 2)
           End If
 
