@@ -7,11 +7,11 @@ Public Class DataSetExportTests
         Data.Tables("Notes").Rows.Add("保留")
         Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
 
-        Answer(AddressOf Cancel)
+        Answer(Settled(AddressOf Cancel))
         DataSetExport.Export(Data)
         Assert.False(IO.File.Exists(File))
 
-        Answer(Typing(File))
+        Answer(Settled(Typing(File)))
         DataSetExport.Export(Data)
         Dim Read As New DataSet
         Read.ReadXml(File)

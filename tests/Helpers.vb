@@ -58,6 +58,14 @@ Friend Module Helpers
                End Sub
     End Function
 
+    ' Mono's file dialog reads its folder on a thread that throws if the dialog closes first.
+    Friend Function Settled(ByVal Reply As Action(Of Form)) As Action(Of Form)
+        Return Sub(f)
+                   Pump(1000)
+                   Reply(f)
+               End Sub
+    End Function
+
     Friend Function Controls(ByVal Parent As Control) As IEnumerable(Of Control)
         Return Parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
     End Function

@@ -61,7 +61,7 @@ Public Class TablePrintPreviewDialogTests
             Dim Export As ToolBarButton = Dialog.ParentToolbar.Buttons.Cast(Of ToolBarButton)().Single(Function(b) Equals(b.Tag, 100))
 
             Dim File As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".xml")
-            Answer(Typing(File))
+            Answer(Settled(Typing(File)))
             Raise(Dialog.ParentToolbar, "OnButtonClick", New ToolBarButtonClickEventArgs(Export))
 
             Dim Read As New DataSet
